@@ -739,6 +739,7 @@ Public Class frmCallCenter
             Rs = My_SELECT_Param(dbCon, sql, Replace(beforemonth, "-", ""))
 
             If Rs.Rows.Count > 0 Then
+                bar.Value = 0
                 bar.Maximum = Rs.Rows.Count()
                 Job_Isok = True
                 For Each row As DataRow In Rs.Rows()
@@ -793,6 +794,7 @@ Public Class frmCallCenter
     Private Sub SendFTP()
 
         Dim ftp As String = "ftp://203.0.113.10"
+        If clientSetupRead("0002", "FTP") <> "" Then ftp = clientSetupRead("0002", "FTP")
         Dim userName As String = "YOUR_FTP_USER"
         Dim password As String = "YOUR_FTP_PASSWORD"
 
