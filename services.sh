@@ -15,8 +15,9 @@ sed "s/sn2026/sn$(date -d yesterday +%Y)/" db/cs2002.sql | mariadb -uroot
 mariadb -uroot -e "CREATE USER IF NOT EXISTS 'csuser'@'%' IDENTIFIED BY 'YOUR_DB_PASSWORD';
 GRANT ALL ON cs2002.* TO 'csuser'@'%';"
 
+# Restarted each time, so that it writes into this checkout's ftp-inbox/.
+ftp="pyftpdlib -i 127.0.0.1 -p 2121"
+pkill -f "$ftp" && while pgrep -f "$ftp" >/dev/null; do sleep 0.1; done
 mkdir -p ftp-inbox
-if ! (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null; then
-    nohup /usr/bin/python3 -m pyftpdlib -i 127.0.0.1 -p 2121 -u YOUR_FTP_USER -P YOUR_FTP_PASSWORD -d "$PWD/ftp-inbox" -w >/tmp/cspCallCenter-ftp.log 2>&1 &
-    for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null && break; sleep 0.2; done
-fi
+nohup /usr/bin/python3 -m $ftp -u YOUR_FTP_USER -P YOUR_FTP_PASSWORD -d "$PWD/ftp-inbox" -w >/tmp/cspCallCenter-ftp.log 2>&1 &
+for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/2121) 2>/dev/null && break; sleep 0.2; done

@@ -5,6 +5,13 @@ Public Class JobTests
     Private ReadOnly Customers() As String = {
         "1001|입원|홍길동|123/4567/90|19800102|M|01012345678|021234567|1500",
         "1002|입원|김영희|987/6543/10|19750505|F|0112223333||0"}
+    Private ReadOnly ReceiptsOfTheLastMonth() As String = {
+        "100|1001|홍길동|@d1|@d1|@d1|10000|현금||0",
+        "101|1002|김영희|@d1|@d1|@d1|30000|카드|카드승인|0",
+        "102|1002|김영희|@d2|@d2|@d2|20000|현금+카드|+카드승인|1000"}
+    Private ReadOnly AdmissionsOfTheLastMonth() As String = {
+        "2|1001|홍길동|123/4567/90|@d1|@d1||내과|이의사",
+        "3|1002|김영희|987/6543/10|@d5|@d5||내과|이의사"}
 
     <Fact>
     Sub LoadConnectsAndOffersTheTwoJobs()
@@ -26,15 +33,8 @@ Public Class JobTests
         form.Close()
 
         AssertLines(Customers, Uploaded("customer"))
-        AssertLines({
-            "100|1001|홍길동|@d1|@d1|@d1|10000|현금||0",
-            "101|1002|김영희|@d1|@d1|@d1|30000|카드|카드승인|0",
-            "102|1002|김영희|@d2|@d2|@d2|20000|현금+카드|+카드승인|1000",
-            "103|1001|홍길동|@d60|@d60|@d60|7000|현금|현금승인|0"}, Uploaded("receipt"))
-        AssertLines({
-            "1|1001|홍길동|123/4567/90|@d90|@d90|@d80|내과|이의사",
-            "2|1001|홍길동|123/4567/90|@d1|@d1||내과|이의사",
-            "3|1002|김영희|987/6543/10|@d5|@d5||내과|이의사"}, Uploaded("enter_hospital"))
+        AssertLines(ReceiptsOfTheLastMonth.Append("103|1001|홍길동|@d60|@d60|@d60|7000|현금|현금승인|0"), Uploaded("receipt"))
+        AssertLines(AdmissionsOfTheLastMonth.Append("1|1001|홍길동|123/4567/90|@d90|@d90|@d80|내과|이의사"), Uploaded("enter_hospital"))
     End Sub
 
     <Fact>
@@ -46,14 +46,8 @@ Public Class JobTests
         form.Close()
 
         AssertLines(Customers, Uploaded("customer"))
-        AssertLines({
-            "100|1001|홍길동|@d1|@d1|@d1|10000|현금||0",
-            "101|1002|김영희|@d1|@d1|@d1|30000|카드|카드승인|0",
-            "102|1002|김영희|@d2|@d2|@d2|20000|현금+카드|+카드승인|1000"}, Uploaded("receipt"))
-        AssertLines({
-            "2|1001|홍길동|123/4567/90|@d1|@d1||내과|이의사",
-            "3|1002|김영희|987/6543/10|@d5|@d5||내과|이의사",
-            "1|1001|홍길동|1234567890|@d90|@d90|@d80|내과|이의사"}, Uploaded("enter_hospital"))
+        AssertLines(ReceiptsOfTheLastMonth, Uploaded("receipt"))
+        AssertLines(AdmissionsOfTheLastMonth.Append("1|1001|홍길동|1234567890|@d90|@d90|@d80|내과|이의사"), Uploaded("enter_hospital"))
         Assert.StartsWith("1|1001|홍길동|1234567890|", Uploaded("enter_hospital").Last())
     End Sub
 

@@ -38,7 +38,7 @@ Public Class PublicCallTests
     <Fact>
     Sub DecryptValueWithTypeHDecryptsThroughTheCryptoLibrary()
         Seed()
-        Dim cipher As String = Sql("SELECT TO_BASE64(AES_ENCRYPT(@p0, @p1))", "홍길동", Key).Rows(0)(0)
+        Dim cipher As String = Encrypted("홍길동")
         Dim form As frmCallCenter = ShowForm()
 
         Assert.Equal("홍길동", form.DecryptValue(cipher, "H"))
@@ -49,7 +49,7 @@ Public Class PublicCallTests
     <Fact>
     Sub DecryptValueFollowsSetupUnlessATypeIsGiven()
         Seed()
-        Dim cipher As String = Sql("SELECT TO_BASE64(AES_ENCRYPT(@p0, @p1))", "홍길동", Key).Rows(0)(0)
+        Dim cipher As String = Encrypted("홍길동")
         Dim form As frmCallCenter = ShowForm()
 
         Assert.Equal(cipher, form.DecryptValue(cipher))

@@ -37,6 +37,11 @@ Module TestSupport
         Next
     End Sub
 
+    ''' <summary>The text as TO_BASE64(AES_ENCRYPT(text, Key)), the input of DecryptValue's type H.</summary>
+    Function Encrypted(ByVal text As String) As String
+        Return Sql("SELECT TO_BASE64(AES_ENCRYPT(@p0, @p1))", text, Key).Rows(0)(0)
+    End Function
+
     Sub SetEncType(ByVal value As String)
         Sql("UPDATE setup SET su_value = @p0 WHERE su_kwamok = '00' AND su_no = '171'", value)
     End Sub
@@ -59,7 +64,7 @@ Module TestSupport
     End Function
 
     ''' <summary>Compares lines in any order; @dN in the expected lines stands for the date N days ago.</summary>
-    Sub AssertLines(ByVal expected() As String, ByVal actual() As String)
+    Sub AssertLines(ByVal expected As IEnumerable(Of String), ByVal actual() As String)
         Dim dated = expected.Select(Function(l) Regex.Replace(l, "@d(\d+)", Function(m) Now.AddDays(-CInt(m.Groups(1).Value)).ToString("yyyyMMdd")))
         Assert.Equal(dated.OrderBy(Function(l) l), actual.OrderBy(Function(l) l))
     End Sub
