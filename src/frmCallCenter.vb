@@ -794,7 +794,8 @@ Public Class frmCallCenter
     Private Sub SendFTP()
 
         Dim ftp As String = "ftp://203.0.113.10"
-        If clientSetupRead("0002", "FTP") <> "" Then ftp = clientSetupRead("0002", "FTP")
+        Dim ftpSetting As String = clientSetupRead("0002", "FTP")
+        If ftpSetting <> "" Then ftp = ftpSetting
         Dim userName As String = "YOUR_FTP_USER"
         Dim password As String = "YOUR_FTP_PASSWORD"
 
