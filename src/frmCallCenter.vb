@@ -275,7 +275,7 @@ Public Class frmCallCenter
         End If
 
         UName = "csuser"
-        UPswd = "YOUR_DB_PASSWORD"
+        UPswd = IniFile_Read(IniFile, "0002", "PWD")
 
         ConStr = "SERVER=" + SvrNm + ";"
         ConStr = ConStr + "PORT=" + dbPort + ";"
@@ -744,7 +744,7 @@ Public Class frmCallCenter
                 Job_Isok = True
                 For Each row As DataRow In Rs.Rows()
                     Application.DoEvents()
-                    FileStr = Trim(row!it_auto & "") & "|" & Trim(row!it_chart & "") & "|" & Trim(row!it_suname & "") & "|" & Trim(row!it_bscode & "") & "|" & Trim(row!it_fymd & "") & "|" & Trim(row!it_ibymd & "") & "|" & Trim(row!it_teymd & "") & "|" & Trim(row!kt_myung & "") & "|" & Trim(row!doctor_name & "")
+                    FileStr = Trim(row!it_auto & "") & "|" & Trim(row!it_chart & "") & "|" & Trim(row!it_suname & "") & "|" & Mid(Trim(row!it_bscode & ""), 1, 3) & "/" & Mid(Trim(row!it_bscode & ""), 4, 4) & "/" & Mid(Trim(row!it_bscode & ""), 9, 2) & "|" & Trim(row!it_fymd & "") & "|" & Trim(row!it_ibymd & "") & "|" & Trim(row!it_teymd & "") & "|" & Trim(row!kt_myung & "") & "|" & Trim(row!doctor_name & "")
 
                     writer.WriteLine(FileStr)
                     bar.Value += 1
@@ -796,8 +796,8 @@ Public Class frmCallCenter
         Dim ftp As String = "ftp://203.0.113.10"
         Dim ftpSetting As String = clientSetupRead("0002", "FTP")
         If ftpSetting <> "" Then ftp = ftpSetting
-        Dim userName As String = "YOUR_FTP_USER"
-        Dim password As String = "YOUR_FTP_PASSWORD"
+        Dim userName As String = clientSetupRead("0002", "FTPUSER")
+        Dim password As String = clientSetupRead("0002", "FTPPWD")
 
         Dim Job_date As String
         Dim strCustomerFile As String
@@ -825,6 +825,7 @@ Public Class frmCallCenter
             ' 인증 정보 설정
             request.Credentials = New NetworkCredential(userName, password)
             request.Method = WebRequestMethods.Ftp.UploadFile
+            request.EnableSsl = True
 
             ' 파일 complete path에서 파일을 읽기위해서 스트림설정
             Using cmdStream = File.OpenRead(strCustomerPath)
@@ -837,8 +838,8 @@ Public Class frmCallCenter
             '' 파일 전송 완료.
         Catch ex As Exception
             ' A failure here, including a missing file when no rows were exported, shows a message
-            ' and skips the remaining uploads.
-            MessageBox.Show(ex.Message)
+            ' (in the unattended run, writes it to the log) and skips the remaining uploads.
+            If Daily(1) = "1" Then ErrLog(ex.Message) Else MessageBox.Show(ex.Message)
             Exit Sub
         End Try
 
@@ -848,6 +849,7 @@ Public Class frmCallCenter
             ' 인증 정보 설정
             request.Credentials = New NetworkCredential(userName, password)
             request.Method = WebRequestMethods.Ftp.UploadFile
+            request.EnableSsl = True
 
             ' 파일 complete path에서 파일을 읽기위해서 스트림설정
             Using cmdStream = File.OpenRead(strReceiptPath)
@@ -859,7 +861,7 @@ Public Class frmCallCenter
 
             '' 파일 전송 완료.
         Catch ex As Exception
-            MessageBox.Show(ex.Message)
+            If Daily(1) = "1" Then ErrLog(ex.Message) Else MessageBox.Show(ex.Message)
             Exit Sub
         End Try
 
@@ -868,6 +870,7 @@ Public Class frmCallCenter
             ' 인증 정보 설정
             request.Credentials = New NetworkCredential(userName, password)
             request.Method = WebRequestMethods.Ftp.UploadFile
+            request.EnableSsl = True
 
             ' 파일 complete path에서 파일을 읽기위해서 스트림설정
             Using cmdStream = File.OpenRead(strHistoryPath)
@@ -879,7 +882,7 @@ Public Class frmCallCenter
 
             '' 파일 전송 완료.
         Catch ex As Exception
-            MessageBox.Show(ex.Message)
+            If Daily(1) = "1" Then ErrLog(ex.Message) Else MessageBox.Show(ex.Message)
         End Try
 
     End Sub

@@ -15,14 +15,22 @@ Public Class JobTests
 
     <Fact>
     Sub LoadConnectsAndOffersTheTwoJobs()
+        Dim dbCon = Function(shown As frmCallCenter) CType(GetType(frmCallCenter).GetField("dbCon", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(shown), MySqlConnection)
         Dim form As frmCallCenter = ShowForm()
-        Dim dbCon = CType(GetType(frmCallCenter).GetField("dbCon", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), MySqlConnection)
         Dim cmbJob = CType(form.Controls("cmbJob"), ComboBox)
 
-        Assert.Equal(ConnectionState.Open, dbCon.State)
+        Assert.Equal(ConnectionState.Open, dbCon(form).State)
         Assert.Equal({"1 초기세팅", "2 Daily Data"}, cmbJob.Items.Cast(Of Object).Select(Function(item) cmbJob.GetItemText(item)))
         Assert.Equal(0, cmbJob.SelectedIndex)
+
         form.Close()
+
+        ' The password is the one in SuClient.ini.
+        form.clientSetupSave("0002", "PWD", "not the password")
+        Dim refused As frmCallCenter = ShowForm()
+        form.clientSetupSave("0002", "PWD", "YOUR_DB_PASSWORD")
+        Assert.NotEqual(ConnectionState.Open, dbCon(refused).State)
+        refused.Close()
     End Sub
 
     <Fact>
@@ -47,8 +55,8 @@ Public Class JobTests
 
         AssertLines(Customers, Uploaded("customer"))
         AssertLines(ReceiptsOfTheLastMonth, Uploaded("receipt"))
-        AssertLines(AdmissionsOfTheLastMonth.Append("1|1001|홍길동|1234567890|@d90|@d90|@d80|내과|이의사"), Uploaded("enter_hospital"))
-        Assert.StartsWith("1|1001|홍길동|1234567890|", Uploaded("enter_hospital").Last())
+        AssertLines(AdmissionsOfTheLastMonth.Append("1|1001|홍길동|123/4567/90|@d90|@d90|@d80|내과|이의사"), Uploaded("enter_hospital"))
+        Assert.StartsWith("1|1001|", Uploaded("enter_hospital").Last())
     End Sub
 
     <Fact>
