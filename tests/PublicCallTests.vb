@@ -36,22 +36,13 @@ Public Class PublicCallTests
     End Sub
 
     <Fact>
-    Sub DecryptValueWithTypeHDecryptsThroughTheCryptoLibrary()
+    Sub DecryptValueDecryptsTypeHGivenOrFromTheSetup()
         Seed()
         Dim cipher As String = Encrypted("홍길동")
         Dim form As frmCallCenter = ShowForm()
 
         Assert.Equal("홍길동", form.DecryptValue(cipher, "H"))
         Assert.Equal("", form.DecryptValue("UgW4A4Ub6Y6Za/wUBVeXKg==", "H"))
-        form.Close()
-    End Sub
-
-    <Fact>
-    Sub DecryptValueFollowsSetupUnlessATypeIsGiven()
-        Seed()
-        Dim cipher As String = Encrypted("홍길동")
-        Dim form As frmCallCenter = ShowForm()
-
         Assert.Equal(cipher, form.DecryptValue(cipher))
         SetEncType("h")
         Assert.Equal("홍길동", form.DecryptValue(cipher))
