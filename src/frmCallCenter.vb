@@ -115,7 +115,6 @@ Public Class frmCallCenter
     ''' overrides the setup value.
     ''' </summary>
     Public Function DecryptValue(ByVal Value As String, Optional ByVal encType As String = "") As String
-        Dim ret As String = ""
         Dim tmp As String
 
         DecryptValue = Value
