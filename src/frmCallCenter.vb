@@ -86,7 +86,7 @@ Public Class frmCallCenter
     ''' </summary>
     Public Function Decryptsql(ByVal decodStr As String, Optional ByVal Aliasname As String = "") As String
 
-        Dim xx As String
+        Dim sqlText As String
         Dim suEncType As String
 
         Decryptsql = ""
@@ -96,17 +96,17 @@ Public Class frmCallCenter
             Case "Y"
                 ' Datareader 를 사용한 SQL문 작성시 return 문자열의 decoding
 
-                xx = "CAST(AES_DECRYPT(UNHEX(" & decodStr & "), '" & EnKey & "') AS CHAR) "
+                sqlText = "CAST(AES_DECRYPT(UNHEX(" & decodStr & "), '" & EnKey & "') AS CHAR) "
             Case Else
-                xx = decodStr
+                sqlText = decodStr
 
         End Select
 
         If Trim(Aliasname) <> "" Then
-            xx = xx & " AS " & Aliasname & " "
+            sqlText = sqlText & " AS " & Aliasname & " "
         End If
 
-        Decryptsql = xx
+        Decryptsql = sqlText
 
     End Function
 
@@ -133,7 +133,7 @@ Public Class frmCallCenter
 
     Public Function DecryptValueFromHIRA(ByVal Value As String) As String
         ' Datareader 를 사용한 SQL문 작성시 return 문자열의 decoding
-        Dim UFile As Object = DllReflection("altaRioCryptCSharp.dll", "clsCryption")
+        Dim Cryption As Object = DllReflection("altaRioCryptCSharp.dll", "clsCryption")
         Dim decryptStr As String
 
         ' This exact stored value returns an empty string without loading the decryption class.
@@ -142,9 +142,9 @@ Public Class frmCallCenter
             Exit Function
         End If
 
-        ' UFile is late-bound, so decryptFromHiraEncryption is resolved by name at run time.
-        decryptStr = UFile.decryptFromHiraEncryption(EnKey, Value, Application.StartupPath)
-        UFile = Nothing
+        ' Cryption is late-bound, so decryptFromHiraEncryption is resolved by name at run time.
+        decryptStr = Cryption.decryptFromHiraEncryption(EnKey, Value, Application.StartupPath)
+        Cryption = Nothing
 
         DecryptValueFromHIRA = decryptStr
     End Function
